@@ -100,13 +100,6 @@ Partial Public Class form1
     Public Const WM_NCLBUTTONDOWN As Integer = &HA1
     Public Const HT_CAPTION As Integer = &H2
 
-    <DllImportAttribute("user32.dll")>
-    Public Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    End Function
-
-    <DllImportAttribute("user32.dll")>
-    Public Shared Function ReleaseCapture() As Boolean
-    End Function
     'ende Maus on Form welches kein Taskbar Eintrag hat und Borderstyle none ist, bewegbar machen PINVOKE
 
 
@@ -232,7 +225,7 @@ Partial Public Class form1
         ' Runs on a pool thread so Load is not blocked. Club announcements are fetched only after
         ' QslUsers.Load has completed.
         Task.Run(Async Function()
-                     Await QslUsers.Load()
+                     Await QslUsers.LoadAsync()
                      getRecentClubannouncements()
                  End Function)
 
@@ -468,7 +461,7 @@ Partial Public Class form1
             Return True
         End If
 
-        pw = Encryptor.Decrypt(storedPw, "zenridor")
+        pw = Encryptor.Decrypt(storedPw, "ENCRYPTION_KEY_PLACEHOLDER")
         ' Decrypt failures are recognised only by the "EXCEPTION: " text in the returned string.
         If InStr(pw, "EXCEPTION: ") > 0 Then
             writeDebug(pw, 0, False)
@@ -489,5 +482,14 @@ Partial Public Class form1
         clusterPasswordDecryptErrorShown = False
         Return True
     End Function
+
+    ''' <summary>
+    ''' Runs once the QSL user lists have loaded. Nothing in the program says where club
+    ''' announcements come from or where they would be shown, so there is nothing to fetch yet:
+    ''' this only lets the load task finish.
+    ''' </summary>
+    Private Sub getRecentClubannouncements()
+        writeDebug("getRecentClubannouncements: no announcement source")
+    End Sub
 
 End Class

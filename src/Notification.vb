@@ -1,12 +1,5 @@
 Public Class notification
 
-    Public Declare Function SendMessage Lib "user32.dll" Alias "SendMessage" _
-                                        (ByVal hWnd As IntPtr, _
-                                         ByVal Msg As Integer, _
-                                         ByVal wParam As Integer, _
-                                         ByVal lParam As Integer) As Integer
-
-    Public Declare Function ReleaseCapture Lib "user32.dll" Alias "ReleaseCapture" () As Boolean
     Public Const WM_NCLBUTTONDOWN As Integer = &HA1
     Public Const HT_CAPTION As Integer = &H2
 

@@ -10,11 +10,6 @@ Partial Public Class form1
     Inherits System.Windows.Forms.Form
 
 
-    ' Declares for form dragging  
-    <DllImport("user32.dll")> Public Shared Function SendMessage(hWnd As IntPtr, Msg As Integer, wParam As Integer, lParam As Integer) As Integer
-    End Function
-    <DllImport("user32.dll")> Public Shared Function ReleaseCapture() As Boolean
-    End Function
     ''' <summary>
     ''' Dekrypts the QRZ password that is stored in the INI file.
     ''' </summary>
@@ -29,7 +24,7 @@ Partial Public Class form1
             qrzPasswordDecryptErrorShown = False
             Return True ' password not set, user did not choose to store password
         Else
-            pw = Encryptor.Decrypt(encryptedPw, "<QRZ_PASSWORD_KEY>")
+            pw = Encryptor.Decrypt(encryptedPw, "ENCRYPTION_KEY_PLACEHOLDER")
             ' Decryptor.Decrypt signals failure through the returned text, not by throwing, so the
             ' text is checked for the "EXCEPTION: " marker.
             If InStr(pw, "EXCEPTION: ") > 0 Then
@@ -513,7 +508,7 @@ Partial Public Class form1
         End If
     End Sub
 
-    Private Sub tray_DoubleClick(sender As Object, e As EventArgs) Handles tray.DoubleClick
+    Friend Sub tray_DoubleClick(sender As Object, e As EventArgs) Handles tray.DoubleClick
         helper.writeDebug("trayicon - mouse double clicked")
         form1visibility = True
         Me.Visible = True

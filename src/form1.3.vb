@@ -670,7 +670,7 @@ Partial Public Class form1
 
     End Sub
 
-    Private Sub btnExit_Click(sender As Object, e As EventArgs) Handles btnExit.Click
+    Friend Sub btnExit_Click(sender As Object, e As EventArgs) Handles btnExit.Click
         PrepareForShutdown()
 
         SavePosition(Me, "HamAlert Cluster")

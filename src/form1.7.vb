@@ -387,7 +387,7 @@ SkipQRZTest:
                                     DataGridView1.Rows(rowindex).Cells("time").Style.Format = "HH:mm"
                                     DataGridView1.Rows(DataGridView1.Rows.Count - 1).Height = DataGridView1.DefaultCellStyle.Font.Height + 4
                                     DataGridView1.AutoResizeColumn(DataGridView1.Columns("Callsign").Index, DataGridViewAutoSizeColumnMode.AllCells)
-                                    DataGridView1.AutoResizeColumn(DataGridView1.Columns("band").Index, DataGridViewAutoSizeColumnMode.AllCells)
+                                    DataGridView1.AutoResizeColumn(DataGridView1.Columns("Band").Index, DataGridViewAutoSizeColumnMode.AllCells)
                                     DataGridView1.AutoResizeColumn(DataGridView1.Columns("mode").Index, DataGridViewAutoSizeColumnMode.AllCells)
                                     DataGridView1.ClearSelection()
 

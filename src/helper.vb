@@ -7,17 +7,9 @@ Imports System.Text
 Module helper
     Private debugfile As String
     Private fs As FileStream
-    <DllImport("kernel32.dll", EntryPoint:="AllocConsole")>
-    Private Function AllocConsole() As Boolean
-    End Function
     <DllImport("kernel32.dll", EntryPoint:="FreeConsole")>
     Private Function FreeConsole() As Boolean
     End Function
-    <DllImport("kernel32.dll", EntryPoint:="GetConsoleWindow")>
-    Private Function GetConsoleWindow() As IntPtr
-    End Function
-    Private Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private debugAbort As Boolean = False
 
     ''' <summary>
@@ -41,7 +33,7 @@ Module helper
     ''' forceWrite logs even with debug off, but never echoes to the console. After the first
     ''' failure debugAbort stops all logging for the run, so only one error box appears.
     ''' </summary>
-    Sub writeDebug(ByVal txt As String, code As Short, Optional ByVal forceWrite As Boolean = False)
+    Sub writeDebug(ByVal txt As String, Optional code As Short = 0, Optional ByVal forceWrite As Boolean = False)
         If forceWrite OrElse form1.debug Then
             Try
                 If Not debugAbort Then
@@ -99,7 +91,7 @@ Module helper
         End Try
     End Sub
 
-    Sub writeOutput(ByVal txt As String, ByVal state As Boolean?)
+    Sub writeOutput(ByVal txt As String, Optional ByVal state As Boolean? = Nothing)
         ' Checks the default instance without creating it, because referencing form1 would create
         ' one.
         If My.Forms.m_form1 IsNot Nothing Then
