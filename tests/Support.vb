@@ -65,8 +65,12 @@ Public Class FakeCluster
 
     Public Sub Send(text As String)
         SyncLock clients
-            For Each c In clients.Where(Function(x) x.Connected)
-                Write(c, text & vbCrLf)
+            For Each c In clients.ToArray()
+                Try
+                    Write(c, text & vbCrLf)
+                Catch ex As IOException
+                    clients.Remove(c)
+                End Try
             Next
         End SyncLock
     End Sub
