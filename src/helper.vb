@@ -31,10 +31,12 @@ Module helper
 
     ''' <summary>
     ''' forceWrite logs even with debug off, but never echoes to the console. After the first
-    ''' failure debugAbort stops all logging for the run, so only one error box appears.
+    ''' failure debugAbort stops all logging for the run, so only one error box appears. Like
+    ''' writeOutput, it checks the default instance without creating it: on another thread that
+    ''' would create a second form1.
     ''' </summary>
     Sub writeDebug(ByVal txt As String, Optional code As Short = 0, Optional ByVal forceWrite As Boolean = False)
-        If forceWrite OrElse form1.debug Then
+        If forceWrite OrElse (My.Forms.m_form1 IsNot Nothing AndAlso form1.debug) Then
             Try
                 If Not debugAbort Then
                     Dim logpath As String = Windows.Forms.Application.StartupPath

@@ -132,6 +132,22 @@ Public Class AppFixture
         mainForm.Invoke(a)
     End Sub
 
+    Public Shared Sub UiBegin(a As Action)
+        mainForm.BeginInvoke(a)
+    End Sub
+
+    ''' <summary>Waits for a message box of the program, closes it and returns its text.</summary>
+    Public Shared Function DismissMessageBox() As String
+        Dim isBox As Func(Of Form, Boolean) = Function(f) f.GetType().Name = "MessageBoxForm"
+        WaitUntil(Function() Ui(Function() Application.OpenForms.Cast(Of Form)().Any(isBox)), 10)
+        Return Ui(Function()
+                      Dim box = Application.OpenForms.Cast(Of Form)().First(isBox)
+                      Dim text = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                      box.Close()
+                      Return text
+                  End Function)
+    End Function
+
     Public Shared Sub WaitUntil(condition As Func(Of Boolean), seconds As Double)
         Dim deadline = DateTime.UtcNow.AddSeconds(seconds)
         Do Until condition()
