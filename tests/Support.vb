@@ -4,6 +4,7 @@ Imports System.Text
 Imports Hamalert_Cluster
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("Hamalert_Cluster.CollectionsByName", "Tests")>
 
 ''' <summary>
 ''' A HamAlert cluster that the tests control: login, set/json, echo, and spots sent on request.
@@ -109,17 +110,29 @@ Public Class AppFixture
         File.WriteAllText(IniFile, "[General]" & vbLf & "User=N0CALL" & vbLf & "PW=secret" & vbLf & "Debug=1" & vbLf &
                           "DisableCheckUpdate=1" & vbLf & "SendShDxAfterStartup=1" & vbLf & "DisableFlashing=1" & vbLf &
                           "[Network]" & vbLf & "Host=127.0.0.1" & vbLf & "Port=" & Cluster.Port & vbLf)
-        uiThread = New Thread(Sub() Call New My.MyApplication().Run(New String() {}))
+        uiThread = New Thread(Sub()
+                                  Launched.Program = New My.MyApplication()
+                                  Launched.Program.Run(New String() {})
+                              End Sub)
         uiThread.SetApartmentState(ApartmentState.STA)
         uiThread.Start()
-        WaitUntil(Function() Application.OpenForms.OfType(Of form1)().Any(Function(f) f.IsHandleCreated), 30)
+        ' Shown: under Mono the form gets a new handle while it loads, and meanwhile Invoke would run
+        ' on the caller's thread.
+        WaitUntil(Function() Application.OpenForms.OfType(Of form1)().Any(Function(f) f.IsHandleCreated AndAlso f.Visible AndAlso f.InvokeRequired), 30)
+        Thread.Sleep(500)
         mainForm = Application.OpenForms.OfType(Of form1)().First()
         WaitUntil(Function() Ui(Function() My.Forms.form1.connected), 30)
     End Sub
 
-    ''' <summary>Ends the program as its Exit button does, after the last test.</summary>
+    Public Shared ReadOnly Property Running As Boolean
+        Get
+            Return uiThread.IsAlive
+        End Get
+    End Property
+
+    ''' <summary>Ends the program as its Exit button does, unless a test has ended it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Ui(Sub() My.Forms.form1.btnExit_Click(Nothing, EventArgs.Empty))
+        If Running Then Ui(Sub() My.Forms.form1.btnExit_Click(Nothing, EventArgs.Empty))
         uiThread.Join(10000)
     End Sub
 
@@ -188,7 +201,37 @@ Public Class AppFixture
     End Function
 End Class
 
+''' <summary>The program's application object; not in AppFixture, whose type initializer waits for it.</summary>
+Friend Class Launched
+    Friend Shared Program As My.MyApplication
+End Class
+
 <CollectionDefinition("App")>
 Public Class AppCollection
+End Class
+
+''' <summary>Runs last: its test ends the program.</summary>
+<CollectionDefinition("~Exit")>
+Public Class ExitCollection
     Implements ICollectionFixture(Of AppFixture)
 End Class
+
+Public Class CollectionsByName
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) c.DisplayName, StringComparer.Ordinal)
+    End Function
+End Class
+
+''' <summary>Answers the program's InputBox titled title with text.</summary>
+Public Module InputBoxes
+    Public Sub Answer(title As String, text As String)
+        AppFixture.WaitUntil(Function() AppFixture.Ui(Function() Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Text = title AndAlso f.Visible)), 10)
+        AppFixture.Ui(Sub()
+                          Dim box = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Text = title AndAlso f.Visible)
+                          box.Controls.OfType(Of TextBox)().First().Text = text
+                          box.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                      End Sub)
+    End Sub
+End Module
