@@ -23,16 +23,9 @@ Public Class ConnectionTests
     Public Sub HeartbeatEchoIsAnswered()
         A.Reset()
         A.WaitUntil(Function() A.Cluster.Count("echo hamalert-cluster-heartbeat-") > 0, 40)
-        A.WaitUntil(Function() Directory.GetFiles(Application.StartupPath, "hamalert_debug_*.log").
-                        Any(Function(f) ReadShared(f).Contains("Heartbeat: echo response received")), 5)
+        A.WaitUntil(Function() A.Log().Contains("Heartbeat: echo response received"), 5)
         Assert.True(A.Ui(Function() My.Forms.form1.connected))
     End Sub
-
-    Friend Shared Function ReadShared(file As String) As String
-        Using r As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
-            Return r.ReadToEnd()
-        End Using
-    End Function
 
     <Fact>
     Public Sub DisconnectClearsAndShDxConnectsWhenOffline()

@@ -13,10 +13,6 @@ Public Class QslQrzUpdateTests
         IO.File.SetLastWriteTimeUtc(file, DateTime.UtcNow - age)
     End Sub
 
-    Private Shared Function Log() As String
-        Return String.Join("", Directory.GetFiles(Application.StartupPath, "hamalert_debug_*.log").Select(Function(f) ConnectionTests.ReadShared(f)))
-    End Function
-
     <Fact>
     Public Sub QslColumnComesFromFreshCacheFiles()
         WriteCache("lotw-users.csv", "DL1QSL,2024-01-01,00:00:00" & vbLf & "K1ABC,2024-01-01,00:00:00" & vbLf, TimeSpan.FromHours(1))
@@ -104,14 +100,14 @@ Public Class QslQrzUpdateTests
                       A.WaitUntil(Function() t.IsCompleted, 40)
                   End Sub
         run()
-        Assert.Contains("Checking for updates is disabled", Log())
+        Assert.Contains("Checking for updates is disabled", A.Log())
         helper.INI_WriteValueToFile("General", "DisableCheckUpdate", "", A.IniFile)
         Try
             run()
         Finally
             helper.INI_WriteValueToFile("General", "DisableCheckUpdate", "1", A.IniFile)
         End Try
-        Assert.Contains("ERROR in checkVersion.", Log())
+        Assert.Contains("ERROR in checkVersion.", A.Log())
         Assert.False(A.Ui(Function() My.Forms.updater.Visible))
         Assert.Equal(title, A.Ui(Function() My.Forms.form1.Text))
 

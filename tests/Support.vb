@@ -192,6 +192,16 @@ Public Class AppFixture
                """,""entity"":""Germany"",""continent"":""EU"",""source"":""rbn""" & extra & "}"
     End Function
 
+    ''' <summary>The program's debug logs, read while it writes them.</summary>
+    Public Shared Function Log() As String
+        Return String.Join("", Directory.GetFiles(Application.StartupPath, "hamalert_debug_*.log").Select(
+            Function(f)
+                Using r As New StreamReader(New FileStream(f, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                    Return r.ReadToEnd()
+                End Using
+            End Function))
+    End Function
+
     Public Shared Function Rows() As Integer
         Return Ui(Function() My.Forms.form1.DataGridView1.Rows.Count)
     End Function

@@ -9,10 +9,6 @@ Public Class WindowTests
         A.Ui(Sub() target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args))
     End Sub
 
-    Private Shared Function Log() As String
-        Return String.Join("", Directory.GetFiles(Application.StartupPath, "hamalert_debug_*.log").Select(Function(f) ConnectionTests.ReadShared(f)))
-    End Function
-
     <Fact>
     Public Sub RestorePositionKeepsTheMinimumSizeAndCentresAWindowOnNoScreen()
         A.Reset()
@@ -121,7 +117,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub DebugLogConsoleAndUnhandledExceptionsAreWritten()
-        Assert.Contains(": Load() Software: ", Log())
+        Assert.Contains(": Load() Software: ", A.Log())
         Dim console As New StringWriter()
         Dim own = System.Console.Out
         System.Console.SetOut(console)
@@ -136,7 +132,7 @@ Public Class WindowTests
         ' As the application framework reports it, but without ending the program.
         Dim report = GetType(Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase).GetMethod("OnUnhandledException", BindingFlags.NonPublic Or BindingFlags.Instance)
         A.Ui(Sub() report.Invoke(Launched.Program, {New Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs(False, New InvalidOperationException("test failure on the UI thread"))}))
-        A.WaitUntil(Function() Log().Contains("UNHANDLED EXCEPTION: System.InvalidOperationException: test failure on the UI thread"), 5)
+        A.WaitUntil(Function() A.Log().Contains("UNHANDLED EXCEPTION: System.InvalidOperationException: test failure on the UI thread"), 5)
     End Sub
 
     <Fact>
@@ -151,9 +147,9 @@ Public Class WindowTests
                 ' Mono here hands a web address to no program (Process.Start).
             End Try
         Next
-        Assert.Contains("qrz.com link clicked", Log())
-        Assert.Contains("qrz.com link spotter clicked", Log())
-        Assert.DoesNotContain("qrz.com link ignored", Log())
+        Assert.Contains("qrz.com link clicked", A.Log())
+        Assert.Contains("qrz.com link spotter clicked", A.Log())
+        Assert.DoesNotContain("qrz.com link ignored", A.Log())
     End Sub
 End Class
 
