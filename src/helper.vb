@@ -31,12 +31,19 @@ Module helper
 
     ''' <summary>
     ''' forceWrite logs even with debug off, but never echoes to the console. After the first
-    ''' failure debugAbort stops all logging for the run, so only one error box appears. Like
-    ''' writeOutput, it checks the default instance without creating it: on another thread that
-    ''' would create a second form1.
+    ''' failure debugAbort stops all logging for the run, so only one error box appears.
     ''' </summary>
     Sub writeDebug(ByVal txt As String, Optional code As Short = 0, Optional ByVal forceWrite As Boolean = False)
-        If forceWrite OrElse (My.Forms.m_form1 IsNot Nothing AndAlso form1.debug) Then
+        ' Like writeOutput, this checks the default instance without creating it: on another thread
+        ' it would be a second form1, so the line is handed to the program's window thread.
+        If My.Forms.m_form1 Is Nothing Then
+            Dim main As form1 = Windows.Forms.Application.OpenForms.OfType(Of form1)().FirstOrDefault()
+            If main IsNot Nothing AndAlso main.IsHandleCreated Then
+                main.BeginInvoke(New Action(Of String, Short, Boolean)(AddressOf writeDebug), txt, code, forceWrite)
+            End If
+            Exit Sub
+        End If
+        If forceWrite OrElse form1.debug Then
             Try
                 If Not debugAbort Then
                     Dim logpath As String = Windows.Forms.Application.StartupPath

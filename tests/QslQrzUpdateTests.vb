@@ -46,6 +46,7 @@ Public Class QslQrzUpdateTests
         Assert.True(sources.IsEqslLoaded)
         Assert.Equal("E", sources.GetUserSourcesShort("DL1NEW"))
         Assert.Equal("", sources.GetUserSourcesShort("DL1OLD"))
+        A.WaitUntil(Function() A.Log().Contains("LoadLotwAsync failed: ") AndAlso A.Log().Contains("eQSL loaded: 1"), 5)
     End Sub
 
     <Fact>
