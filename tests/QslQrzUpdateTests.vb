@@ -51,32 +51,26 @@ Public Class QslQrzUpdateTests
 
     <Fact>
     Public Sub QrzCheckWithoutCredentialsOrSwitchedOffLetsEverySpotThrough()
-        helper.INI_WriteValueToFile("QRZ", "ignore", "1", A.IniFile)
+        A.SetQrz("1", "", "")
         Try
             A.Reset()
             Assert.False(A.Ui(Function() My.Forms.form1.qrzignore))
             A.Cluster.Send(A.Spot("DL1NOQ", "OK1XYZ", "14.062", DateTime.UtcNow.ToString("HH:mm")))
             A.WaitUntil(Function() A.Rows() = 1, 10)
 
-            helper.INI_WriteValueToFile("QRZ", "user", "qrzuser", A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "pw", Encryptor.Encrypt("qrzpw", "ENCRYPTION_KEY_PLACEHOLDER"), A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "ignore", "", A.IniFile)
+            A.SetQrz("", "qrzuser", "qrzpw")
             A.Reset()
             Assert.Equal("qrzpw", A.Ui(Function() My.Forms.form1.qrzpwDecrypted))
             A.Cluster.Send(A.Spot("DL2NOQ", "OK1XYZ", "14.062", DateTime.UtcNow.ToString("HH:mm")))
             A.WaitUntil(Function() A.Rows() = 1, 10)
         Finally
-            helper.INI_WriteValueToFile("QRZ", "ignore", "", A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "user", "", A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "pw", "", A.IniFile)
+            A.SetQrz("", "", "")
         End Try
     End Sub
 
     <Fact>
     Public Sub QrzCheckIgnoresASpotWhoseCallIsNotFoundAlsoWithoutItsSuffix()
-        helper.INI_WriteValueToFile("QRZ", "ignore", "1", A.IniFile)
-        helper.INI_WriteValueToFile("QRZ", "user", "qrzuser", A.IniFile)
-        helper.INI_WriteValueToFile("QRZ", "pw", Encryptor.Encrypt("qrzpw", "ENCRYPTION_KEY_PLACEHOLDER"), A.IniFile)
+        A.SetQrz("1", "qrzuser", "qrzpw")
         Try
             A.Reset()
             Assert.True(A.Ui(Function() My.Forms.form1.qrzignore))
@@ -85,19 +79,16 @@ Public Class QslQrzUpdateTests
             A.WaitUntil(Function() A.Ui(Function() My.Forms.form1.rtOutput.Text).Contains("Ignoring spot DL1QRZ/P (Spotter: OK1XYZ) - DL1QRZ/P not found on qrz.com (checked all versions without suffix)"), 30)
             Assert.Equal(0, A.Rows())
         Finally
-            helper.INI_WriteValueToFile("QRZ", "ignore", "", A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "user", "", A.IniFile)
-            helper.INI_WriteValueToFile("QRZ", "pw", "", A.IniFile)
+            A.SetQrz("", "", "")
         End Try
     End Sub
 
     <Fact>
     Public Sub UpdateCheckIsSkippedWhenDisabledAndOnlyLoggedWhenNoSourceAnswers()
         A.Reset()
-        Dim check = GetType(form1).GetMethod("checkForUpdatesAsync", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim title = A.Ui(Function() My.Forms.form1.Text)
         Dim run = Sub()
-                      Dim t = A.Ui(Function() CType(check.Invoke(My.Forms.form1, {A.IniFile}), Task))
+                      Dim t = CType(A.CallPrivate(A.Ui(Function() My.Forms.form1), "checkForUpdatesAsync", A.IniFile), Task)
                       A.WaitUntil(Function() t.IsCompleted, 40)
                   End Sub
         run()

@@ -24,8 +24,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub DialogLoadsTheIniAndSaveWritesEveryFieldAndAppliesIt()
         A.Reset("HideColumns", "", "PurgeSpotsAfterHours", "100")
-        helper.INI_WriteValueToFile("QRZ", "user", "qrzuser", A.IniFile)
-        helper.INI_WriteValueToFile("QRZ", "pw", Encryptor.Encrypt("qrzpw", "ENCRYPTION_KEY_PLACEHOLDER"), A.IniFile)
+        A.SetQrz("", "qrzuser", "qrzpw")
         Dim logins = A.Cluster.Logins
         Dim s = Dialog()
         A.Ui(Sub()
@@ -68,8 +67,7 @@ Public Class SettingsTests
                  Assert.True(f.DataGridView1.Columns("iotaref").Visible)
              End Sub)
         Assert.Equal(logins, A.Cluster.Logins)
-        helper.INI_WriteValueToFile("QRZ", "user", "", A.IniFile)
-        helper.INI_WriteValueToFile("QRZ", "pw", "", A.IniFile)
+        A.SetQrz("", "", "")
         A.Reset("HideConsole", "", "Timesort", "ASC", "Fontsize", "12", "PurgeSpotsAfterHours", "0", "BGColor", "",
                 "HideColumns", "Country:0,iotaref:1")
         Assert.True(A.Ui(Function() My.Forms.form1.DataGridView1.Columns("Country").Visible AndAlso Not My.Forms.form1.DataGridView1.Columns("iotaref").Visible))
@@ -132,8 +130,7 @@ Public Class SettingsTests
              End Sub)
         Save()
         Assert.Empty(names())
-        Dim valueName = GetType(settings).GetMethod("GetAutostartValueName", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Assert.Equal("", A.Ui(Function() valueName.Invoke(My.Forms.settings, {" "})))
+        Assert.Equal("", A.CallPrivate(A.Ui(Function() My.Forms.settings), "GetAutostartValueName", " "))
     End Sub
 
     <Fact>
@@ -141,11 +138,10 @@ Public Class SettingsTests
         A.Reset()
         ' Both test buttons are hidden in the designer (Visible = False), so their handlers are called.
         Dim s = Dialog()
-        Dim click = Sub(name As String) A.Ui(Sub() GetType(settings).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s, {Nothing, EventArgs.Empty}))
-        click("Button2_Click")
+        A.CallPrivate(s, "Button2_Click", Nothing, EventArgs.Empty)
         Assert.Equal("TEST TEST TEST", A.Ui(Function() My.Forms.notification.lblContent.Text))
         Assert.True(A.Ui(Function() My.Forms.notification.Visible))
-        click("btTestNotification_Click")
+        A.CallPrivate(s, "btTestNotification_Click", Nothing, EventArgs.Empty)
         Assert.StartsWith("N0CALL on 14.267 (20M/SSB) UTC ", A.Ui(Function() My.Forms.form1.tray.BalloonTipText))
         A.Ui(Sub()
                  My.Forms.notification.Close()

@@ -37,9 +37,9 @@ Public Class SpotTests
 
         ' A click on the notification's text brings the main window back; its X confirms.
         A.Ui(Sub() My.Forms.form1.Visible = False)
-        A.Ui(Sub() My.Forms.notification.GetType().GetMethod("lblContent_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(My.Forms.notification, {Nothing, EventArgs.Empty}))
+        A.CallPrivate(A.Ui(Function() My.Forms.notification), "lblContent_Click", Nothing, EventArgs.Empty)
         Assert.True(A.Ui(Function() My.Forms.form1.Visible))
-        A.Ui(Sub() My.Forms.notification.GetType().GetMethod("PictureBox1_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(My.Forms.notification, {Nothing, EventArgs.Empty}))
+        A.CallPrivate(A.Ui(Function() My.Forms.notification), "PictureBox1_Click", Nothing, EventArgs.Empty)
         Assert.Equal("OK", A.Ui(Function() My.Forms.form1.btnOK.Text))
         Assert.Equal("", A.Cell(0, "neu"))
         Assert.Equal(Color.Black.ToArgb(), A.Ui(Function() My.Forms.form1.DataGridView1.Rows(0).Cells(1).Style.BackColor.ToArgb()))
@@ -134,7 +134,7 @@ Public Class SpotTests
         A.Reset("PurgeSpotsAfterHours", "1")
         SendAndWait(A.Spot("DL8AA", "OK1XYZ", "14.062", DateTime.UtcNow.AddMinutes(-90).ToString("HH:mm")), 1)
         SendAndWait(A.Spot("DL9AA", "OK1XYZ", "14.062", Now), 2)
-        A.Ui(Sub() GetType(form1).GetMethod("PurgeExpiredSpots", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(My.Forms.form1, Nothing))
+        A.CallPrivate(A.Ui(Function() My.Forms.form1), "PurgeExpiredSpots")
         Assert.Equal(1, A.Rows())
         Assert.Equal("DL9AA", A.Cell(0, "Callsign"))
         Assert.Equal("OK (1)", A.Ui(Function() My.Forms.form1.btnOK.Text))

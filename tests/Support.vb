@@ -192,6 +192,18 @@ Public Class AppFixture
                """,""entity"":""Germany"",""continent"":""EU"",""source"":""rbn""" & extra & "}"
     End Function
 
+    ''' <summary>Calls a handler or method of the program's that is not public, on its thread.</summary>
+    Public Shared Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+        Return Ui(Function() target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(target, args))
+    End Function
+
+    ''' <summary>The QRZ section of the INI; a password is stored encrypted, as Settings does.</summary>
+    Public Shared Sub SetQrz(ignore As String, user As String, pw As String)
+        helper.INI_WriteValueToFile("QRZ", "ignore", ignore, IniFile)
+        helper.INI_WriteValueToFile("QRZ", "user", user, IniFile)
+        helper.INI_WriteValueToFile("QRZ", "pw", If(pw = "", "", Encryptor.Encrypt(pw, "ENCRYPTION_KEY_PLACEHOLDER")), IniFile)
+    End Sub
+
     ''' <summary>The program's debug logs, read while it writes them.</summary>
     Public Shared Function Log() As String
         Return String.Join("", Directory.GetFiles(Application.StartupPath, "hamalert_debug_*.log").Select(

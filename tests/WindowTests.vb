@@ -5,10 +5,6 @@ Imports A = Hamalert_Cluster.AppFixture
 
 <Collection("App")>
 Public Class WindowTests
-    Private Shared Sub CallPrivate(target As Object, name As String, ParamArray args As Object())
-        A.Ui(Sub() target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args))
-    End Sub
-
     <Fact>
     Public Sub RestorePositionKeepsTheMinimumSizeAndCentresAWindowOnNoScreen()
         A.Reset()
@@ -64,7 +60,7 @@ Public Class WindowTests
         Assert.True(A.Ui(Function() My.Forms.form1.connected))
 
         ' Left click and double click on the tray icon bring the window back.
-        CallPrivate(A.Ui(Function() My.Forms.form1), "tray_MouseClick", Nothing, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        A.CallPrivate(A.Ui(Function() My.Forms.form1), "tray_MouseClick", Nothing, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
         Assert.True(A.Ui(Function() My.Forms.form1.Visible))
         A.Ui(Sub() My.Forms.form1.Visible = False)
         A.Ui(Sub() My.Forms.form1.tray_DoubleClick(Nothing, EventArgs.Empty))
@@ -76,7 +72,7 @@ Public Class WindowTests
     Public Sub RightClickOnTheTrayOpensTheMenuWhoseOpenRestoresTheWindow()
         A.Reset()
         A.Ui(Sub() My.Forms.form1.Visible = False)
-        CallPrivate(A.Ui(Function() My.Forms.form1), "tray_MouseClick", Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+        A.CallPrivate(A.Ui(Function() My.Forms.form1), "tray_MouseClick", Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
         Assert.True(A.Ui(Function() My.Forms.trayform.Visible AndAlso My.Forms.trayform.trayMenu.Visible))
         A.Ui(Sub() My.Forms.trayform.mnuOpen.PerformClick())
         A.WaitUntil(Function() A.Ui(Function() My.Forms.form1.Visible AndAlso Not My.Forms.trayform.Visible), 5)
@@ -142,7 +138,7 @@ Public Class WindowTests
         A.WaitUntil(Function() A.Rows() = 1, 10)
         For Each column In {0, 3}
             Try
-                CallPrivate(A.Ui(Function() My.Forms.form1), "DataGridView1_CellClick", Nothing, New DataGridViewCellEventArgs(column, 0))
+                A.CallPrivate(A.Ui(Function() My.Forms.form1), "DataGridView1_CellClick", Nothing, New DataGridViewCellEventArgs(column, 0))
             Catch ex As Exception When TypeOf ex.GetBaseException() Is Win32Exception
                 ' Mono here hands a web address to no program (Process.Start).
             End Try
