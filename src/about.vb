@@ -7,8 +7,10 @@ Public Class about
 
     Friend WithEvents lblProduct As New Label With {.Location = New Point(12, 12), .Size = New Size(300, 40),
                                                     .Font = New Font("Verdana", 10.0!, FontStyle.Bold)}
-    Friend WithEvents btnDonationKey As New Button With {.Text = "Enter donation key", .Location = New Point(12, 60), .Size = New Size(140, 26)}
-    Friend WithEvents btnClose As New Button With {.Text = "Close", .Location = New Point(212, 60), .Size = New Size(100, 26)}
+    Friend WithEvents btnDonationKey As New Button With {.Text = "Enter donation key", .Location = New Point(12, 60), .Size = New Size(140, 26),
+                                                      .BackColor = Color.Gray, .ForeColor = Color.LightGray}
+    Friend WithEvents btnClose As New Button With {.Text = "Close", .Location = New Point(212, 60), .Size = New Size(100, 26),
+                                                .BackColor = Color.Gray, .ForeColor = Color.LightGray}
 
     Public Sub New()
         Text = "About"
@@ -19,8 +21,6 @@ Public Class about
         BackColor = Color.Black
         ForeColor = Color.LightGray
         ClientSize = New Size(324, 98)
-        btnDonationKey.ForeColor = Color.Black
-        btnClose.ForeColor = Color.Black
         lblProduct.Text = Application.ProductName & vbCrLf & "Version " & Application.ProductVersion
         Controls.AddRange(New Control() {lblProduct, btnDonationKey, btnClose})
     End Sub
