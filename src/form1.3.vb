@@ -361,17 +361,19 @@ Partial Public Class form1
         ApplyTaskbarVisibility()
 
         Dim toFront As String = helper.INI_ReadValueFromFile("General", "NotificationOnTop", "", Me.inifile)
-        ' NotificationOnTop and useutc are only ever set to True here, so reading the file again
-        ' never turns them off.
         If toFront = "1" Then
             helper.writeDebug("Setting-General-NotificationOnTop=1", 0, False)
             NotificationOnTop = True
+        Else
+            NotificationOnTop = False
         End If
 
         Dim utconoff As String = helper.INI_ReadValueFromFile("General", "UseUTC", "", Me.inifile)
         If utconoff = "1" Then
             helper.writeDebug("Setting-General-UseUTC=1", 0, False)
             useutc = True
+        Else
+            useutc = False
         End If
 
         Dim minOnClose As String = helper.INI_ReadValueFromFile("General", "MinimizeOnClose", "", Me.inifile)

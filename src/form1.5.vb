@@ -89,8 +89,8 @@ Partial Public Class form1
             btnShDX100.Visible = False
             btnSettings.Left = 175
             btnExit.Left = btnSettings.Left + btnSettings.Width + 1
-            DataGridView1.Top = HeartbeatIntervalSeconds
-            DataGridView1.Height = Me.Height - HeartbeatIntervalSeconds - btnPanel.Height - 40
+            DataGridView1.Top = 30
+            DataGridView1.Height = Me.Height - 30 - btnPanel.Height - 40
         Else
             rtOutput.Visible = True
             DataGridView1.Top = 126

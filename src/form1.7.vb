@@ -177,6 +177,7 @@ Partial Public Class form1
 
                             Try
                                 add = True
+                                foundOnQRZ = True
 
                                 ' A parse or field error is caught at the end of the loop body and
                                 ' skips only this object.
@@ -230,11 +231,10 @@ Partial Public Class form1
                                     state = stateToken.ToString()
                                 End If
 
-                                ' The comment is capped at HeartbeatIntervalSeconds characters,
-                                ' e.g. a value of 30 keeps the first 30 characters. Len of a
-                                ' missing comment is 0, so nothing is cut.
-                                If Len(comment) > HeartbeatIntervalSeconds Then
-                                    comment = Mid(comment, 1, HeartbeatIntervalSeconds)
+                                ' The comment is capped at 30 characters. Len of a missing
+                                ' comment is 0, so nothing is cut.
+                                If Len(comment) > 30 Then
+                                    comment = Mid(comment, 1, 30)
                                 End If
 
                                 If useutc = True Then
@@ -259,9 +259,8 @@ Partial Public Class form1
                                     If InStr(errorcheck, "incorrect", vbBinaryCompare) > 0 Then
                                         writeOutput("Error connecting qrz.com: " & errorcheck, False)
                                         writeDebug("tcpListenerPassiv -Error connecting qrz.com: " & errorcheck)
-                                        ' On this path foundOnQRZ keeps the value left by the
-                                        ' previous object in the batch, which is True for the
-                                        ' first object.
+                                        ' On this path foundOnQRZ stays True, as set for each
+                                        ' object.
                                         GoTo SkipQRZTest
                                     End If
 

@@ -111,7 +111,7 @@ Partial Class form1
         Me.btnOK.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.btnOK.Location = New System.Drawing.Point(3, 7)
         Me.btnOK.Name = "btnOK"
-        Me.btnOK.Size = New System.Drawing.Size(HeartbeatSilenceTimeoutSeconds, 26)
+        Me.btnOK.Size = New System.Drawing.Size(90, 26)
         Me.btnOK.TabIndex = 6
         Me.btnOK.Text = "OK"
         Me.btnOK.UseVisualStyleBackColor = False

@@ -66,7 +66,7 @@ Module helper
                     Dim line As String = timestamp1 & ": " & txt & vbLf
                     Print(1, line)
                     If Not forceWrite AndAlso form1.debugconsole Then
-                        writeToConsole(timestamp1 & ": " & txt, 0)
+                        writeToConsole(timestamp1 & ": " & txt, code)
                     End If
                 End If
             Catch ex As Exception

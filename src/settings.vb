@@ -769,7 +769,7 @@ Public Class settings
 
     Private Sub lbFGColor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbFGColor.Click
         Dim col As Color
-        col = Color.White
+        col = Color.FromArgb(tbFGColor.Text)
         Dim dlg As New ColorDialog()
         dlg.Color = col
         Dim oc As DialogResult
@@ -784,7 +784,7 @@ Public Class settings
 
     Private Sub lblBGColor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblBGColor.Click
         Dim col As Color
-        col = Color.Red
+        col = Color.FromArgb(tbBGColor.Text)
         Dim dlg As New ColorDialog()
         dlg.Color = col
         Dim oc As DialogResult

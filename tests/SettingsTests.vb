@@ -41,9 +41,16 @@ Public Class SettingsTests
                  s.ebFontsize.Value = 10
                  s.nudPurgeSpotsHours.Value = 5
                  s.tbBGColor.Text = CStr(Color.Green.ToArgb())
+                 s.tbFGColor.Text = CStr(Color.Blue.ToArgb())
                  s.chkHideColumns.SetItemChecked(s.chkHideColumns.Items.IndexOf("Country"), True)
                  s.chkHideColumns.SetItemChecked(s.chkHideColumns.Items.IndexOf("iotaref"), False)
              End Sub)
+        ' A colour picker that is cancelled keeps the colour chosen before.
+        For Each swatch In {"lblBGColor_Click", "lbFGColor_Click"}
+            A.UiBegin(Sub() GetType(settings).GetMethod(swatch, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s, {Nothing, EventArgs.Empty}))
+            A.WaitUntil(Function() A.Ui(Function() Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Text = "Color" AndAlso f.Visible)), 10)
+            A.Ui(Sub() Application.OpenForms.Cast(Of Form)().First(Function(f) f.Text = "Color").CancelButton.PerformClick())
+        Next
         Save()
         Assert.False(A.Ui(Function() s.Visible))
         Assert.Equal("1", Ini("IsPWEncrypted"))
@@ -63,12 +70,13 @@ Public Class SettingsTests
                  Assert.Equal(10, f.DataGridView1.DefaultCellStyle.Font.Size)
                  Assert.Equal(5, f.PurgeSpotsAfterHours)
                  Assert.Equal(Color.Green.ToArgb(), f.NewBGColor.ToArgb())
+                 Assert.Equal(Color.Blue.ToArgb(), f.newFGColor.ToArgb())
                  Assert.False(f.DataGridView1.Columns("Country").Visible)
                  Assert.True(f.DataGridView1.Columns("iotaref").Visible)
              End Sub)
         Assert.Equal(logins, A.Cluster.Logins)
         A.SetQrz("", "", "")
-        A.Reset("HideConsole", "", "Timesort", "ASC", "Fontsize", "12", "PurgeSpotsAfterHours", "0", "BGColor", "",
+        A.Reset("HideConsole", "", "Timesort", "ASC", "Fontsize", "12", "PurgeSpotsAfterHours", "0", "BGColor", "", "FGColor", "",
                 "HideColumns", "Country:0,iotaref:1")
         Assert.True(A.Ui(Function() My.Forms.form1.DataGridView1.Columns("Country").Visible AndAlso Not My.Forms.form1.DataGridView1.Columns("iotaref").Visible))
     End Sub
