@@ -339,9 +339,9 @@ Partial Public Class form1
     ''' </summary>
     Private Sub readINIValues(ByVal inifile As Object)
         '---
-        Dim debug As String = helper.INI_ReadValueFromFile("General", "DebugConsole", "", inifile)
+        Dim debugCons As String = helper.INI_ReadValueFromFile("General", "DebugConsole", "", inifile)
 
-        If debug = "1" Then
+        If debugCons = "1" Then
             debugconsole = True
         Else
             debugconsole = False

@@ -312,7 +312,7 @@ Partial Public Class form1
                                 End If
 SkipQRZTest:
 
-                                Dim gMapQuery As String = $"https://qrz.com/db/{fullCallsign}"
+                                Dim qrzLink As String = $"https://qrz.com/db/{fullCallsign}"
 
                                 writeDebug($"tcpListenerPassiv: check if new spot ({fullCallsign},{spotter},{spottime}) is already in table")
 
@@ -376,10 +376,10 @@ SkipQRZTest:
                                     ' The sixth value is "1" only while alerting is enabled. The
                                     ' highlight pass below colours rows whose "neu" cell is "1".
                                     If alertingDisabled = False Then
-                                        rowindex = DataGridView1.Rows.Add(fullCallsign, entity, continent, spotter, frequency, "1", band, fmode, dxtime, spotSource, comment, gMapQuery, "QRZ",
+                                        rowindex = DataGridView1.Rows.Add(fullCallsign, entity, continent, spotter, frequency, "1", band, fmode, dxtime, spotSource, comment, qrzLink, "QRZ",
                                                                           Summit, SummitName, SummitMeters, SummitPoints, WWFFRef, WWFFName, WWFFDivision, state, IOTA, IOTAGroupName, triggerComment, QSLsources, snr, speed)
                                     Else
-                                        rowindex = DataGridView1.Rows.Add(fullCallsign, entity, continent, spotter, frequency, "", band, fmode, dxtime, spotSource, comment, gMapQuery, "QRZ",
+                                        rowindex = DataGridView1.Rows.Add(fullCallsign, entity, continent, spotter, frequency, "", band, fmode, dxtime, spotSource, comment, qrzLink, "QRZ",
                                                                           Summit, SummitName, SummitMeters, SummitPoints, WWFFRef, WWFFName, WWFFDivision, state, IOTA, IOTAGroupName, triggerComment, QSLsources, snr, speed)
                                     End If
 
@@ -488,12 +488,12 @@ SkipQRZTest:
                                     notification.Show()
                                     notification.BringToFront()
                                     'auto-adjust window height for single line (empty lblcontent = 78px)
-                                    Dim xtxt As Double = notification.lblContent.Height
+                                    Dim contentHeight As Double = notification.lblContent.Height
                                     ' 78 px is the label height with no content. The window grows
                                     ' by the excess plus 10, e.g. a 118 px label adds 50 px.
-                                    If xtxt > 78 Then
-                                        Dim z As Double = xtxt - 78
-                                        notification.Height += z + 10
+                                    If contentHeight > 78 Then
+                                        Dim excess As Double = contentHeight - 78
+                                        notification.Height += excess + 10
                                     End If
                                     If NotificationOnTop = True Then notification.TopMost = True
                                 End If

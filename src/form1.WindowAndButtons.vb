@@ -106,7 +106,7 @@ Partial Public Class form1
         helper.writeDebug("startListener() is managed automatically by ConnectAndStartSessionAsync")
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnDisconnect.Click
+    Private Sub btnDisconnect_Click(sender As Object, e As EventArgs) Handles btnDisconnect.Click
         helper.writeDebug("button disconnect clicked")
         Disconnect()
     End Sub
@@ -264,7 +264,7 @@ Partial Public Class form1
         helper.writeDebug("application closed")
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearConsole.Click
+    Private Sub btnClearConsole_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearConsole.Click
         If hideConsole Then
             helper.writeDebug("button cleartable clicked")
             confirmOK()
@@ -341,7 +341,7 @@ Partial Public Class form1
         End Try
     End Sub
 
-    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         helper.writeDebug("button confirmOK clicked")
         confirmOK()
     End Sub
@@ -406,7 +406,7 @@ Partial Public Class form1
         helper.writeDebug("sh/dx 100 sent to cluster")
     End Sub
 
-    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles btnShDX100.Click
+    Private Sub btnShDX100_Click(sender As Object, e As EventArgs) Handles btnShDX100.Click
         helper.writeDebug("button sh/dx/100 clicked")
         ' When not connected, this only triggers a connect and returns. The sh/dx request is not
         ' sent in this click.
@@ -477,7 +477,7 @@ Partial Public Class form1
         End If
     End Sub
 
-    Private Sub Button3_Click_1(sender As Object, e As EventArgs) Handles btnSettings.Click
+    Private Sub btnSettings_Click(sender As Object, e As EventArgs) Handles btnSettings.Click
         settings.Show()
     End Sub
 
@@ -562,7 +562,7 @@ Partial Public Class form1
 
     End Sub
 
-    Private Sub Button5_Click(sender As Object, e As EventArgs) Handles btnAbout.Click
+    Private Sub btnAbout_Click(sender As Object, e As EventArgs) Handles btnAbout.Click
         about.Show()
     End Sub
 

@@ -15,7 +15,7 @@ Public Class settings
     ''' </summary>
     Dim oldHost As String
     Dim oldPort As String
-    Dim oldUSer As String
+    Dim oldUser As String
     Dim oldPW As String
 
     ''' <summary>
@@ -197,7 +197,7 @@ Public Class settings
         Dim bHideConsole As String
         Dim bDebugconsole As String
         Dim qpw As String
-        Dim qpww As String
+        Dim decryptedPw As String
         Dim iqrz As String
         Dim qrzuser As String
         Dim bFrequencyCheck As String
@@ -205,19 +205,19 @@ Public Class settings
         Dim purgeSpotsAfterHours As String
 
         'PW check encrypted or not ?
-        Dim enp As String
+        Dim isPWEncrypted As String
         ' When the flag is not "1", PW is read as plain text. The next save replaces it with the
         ' encrypted form.
-        enp = INI_ReadValueFromFile("General", "IsPWEncrypted", "", form1.inifile)
-        If enp = "1" Then
+        isPWEncrypted = INI_ReadValueFromFile("General", "IsPWEncrypted", "", form1.inifile)
+        If isPWEncrypted = "1" Then
             'PW is encrypted
-            qpww = Encryptor.Decrypt(INI_ReadValueFromFile("General", "PW", "", form1.inifile), "ENCRYPTION_KEY_PLACEHOLDER")
+            decryptedPw = Encryptor.Decrypt(INI_ReadValueFromFile("General", "PW", "", form1.inifile), "ENCRYPTION_KEY_PLACEHOLDER")
             ' A result containing "EXCEPTION: " is treated as a failed decrypt, and the field is
             ' left blank.
-            If InStr(qpww, "EXCEPTION: ") > 0 Then
+            If InStr(decryptedPw, "EXCEPTION: ") > 0 Then
                 ebPW.Text = ""
             Else
-                ebPW.Text = qpww
+                ebPW.Text = decryptedPw
             End If
         Else
             ebPW.Text = INI_ReadValueFromFile("General", "PW", "", form1.inifile)
@@ -227,7 +227,7 @@ Public Class settings
         oldPW = ebPW.Text
 
         ebUser.Text = INI_ReadValueFromFile("General", "User", "", form1.inifile)
-        oldUSer = ebUser.Text
+        oldUser = ebUser.Text
 
         host = INI_ReadValueFromFile("Network", "Host", "", form1.inifile)
         port = INI_ReadValueFromFile("Network", "Port", "", form1.inifile)
@@ -265,11 +265,11 @@ Public Class settings
         ' empty one leaves the field as it is.
         If qpw <> "" Then
             'PW is encrypted
-            qpww = Encryptor.Decrypt(qpw, "ENCRYPTION_KEY_PLACEHOLDER")
-            If InStr(qpww, "EXCEPTION: ") > 0 Then
+            decryptedPw = Encryptor.Decrypt(qpw, "ENCRYPTION_KEY_PLACEHOLDER")
+            If InStr(decryptedPw, "EXCEPTION: ") > 0 Then
                 ebQRZpw.Text = ""
             Else
-                ebQRZpw.Text = qpww
+                ebQRZpw.Text = decryptedPw
             End If
         End If
 
@@ -461,7 +461,7 @@ Public Class settings
 
             Dim previousUser As String
             Dim username As String
-            previousUser = oldUSer
+            previousUser = oldUser
             username = ebUser.Text.Trim()
             ' This is a warning only and the save continues. With a blank user,
             ' ApplyAutostartSetting writes no Run entry.
@@ -475,10 +475,10 @@ Public Class settings
             Dim host As String
             Dim port As String
             Dim naU As String
-            Dim naUpw As String
-            naUpw = ebPW.Text
+            Dim newPw As String
+            newPw = ebPW.Text
             Dim pwe As String
-            pwe = Hamalert_Cluster.Encryptor.Encrypt(naUpw, "ENCRYPTION_KEY_PLACEHOLDER")
+            pwe = Hamalert_Cluster.Encryptor.Encrypt(newPw, "ENCRYPTION_KEY_PLACEHOLDER")
 
 
             Dim qpw As String
@@ -488,7 +488,7 @@ Public Class settings
 
             host = ebHostname.Text
             port = ebPort.Text
-            If user = "" Or naUpw = "" Then
+            If user = "" Or newPw = "" Then
                 MsgBox("Please enter username and password")
                 Return False
             End If
@@ -823,7 +823,7 @@ Public Class settings
         form1.Visible = False
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbDisableAlerting.CheckedChanged
+    Private Sub cbDisableAlerting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbDisableAlerting.CheckedChanged
 
     End Sub
 
@@ -834,7 +834,7 @@ Public Class settings
         End If
 
         'Disconnect & connect with new user/pw - if user or pw has been changed
-        If oldPort <> ebPort.Text Or oldHost <> ebHostname.Text Or oldUSer <> ebUser.Text Or oldPW <> ebPW.Text Then
+        If oldPort <> ebPort.Text Or oldHost <> ebHostname.Text Or oldUser <> ebUser.Text Or oldPW <> ebPW.Text Then
             form1.TelnetRestartNeeded = True
             form1.fromSetup = True
         Else
