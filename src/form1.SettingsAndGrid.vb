@@ -273,13 +273,12 @@ Partial Public Class form1
 
             If columnHeaderText = "Time" Then
 
-                ' The SortOrder values are 1 = Ascending and 2 = Descending. None (0) leaves
-                ' timesort unchanged.
-                Dim sortState As Int16 = DataGridView1.SortOrder
+                ' SortOrder.None leaves timesort unchanged.
+                Dim sortState As SortOrder = DataGridView1.SortOrder
 
-                If sortState = 1 Then
+                If sortState = SortOrder.Ascending Then
                     timesort = "ASC"
-                ElseIf sortState = 2 Then
+                ElseIf sortState = SortOrder.Descending Then
                     timesort = "DESC"
                 End If
 
@@ -473,8 +472,8 @@ Partial Public Class form1
         If setFont <> "" Then
             fontsize = Int(setFont)
         Else
-            ' With no Fontsize set, HTTOP (12) is used.
-            fontsize = HTTOP
+            ' With no Fontsize set, 12 is used.
+            fontsize = 12
         End If
 
         '----- the spots list is sorted ASC (asc) or DESC (desc) - default on first startup is asc

@@ -244,19 +244,18 @@ Partial Public Class form1
     '
     Public Sub SavePosition(frm As Form, app_name As String)
         helper.INI_WriteValueToFile("Geometry-" & frm.Name, "WindowState", CInt(frm.WindowState), inifile)
-        ' 0 is FormWindowState.Normal. When the form is minimized or maximized,
-        ' Left/Top/Width/Height do not describe the normal window, so RestoreBounds is saved
-        ' instead.
-        If CInt(frm.WindowState) = 0 Then
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Left", CInt(frm.Left), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Top", CInt(frm.Top), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Width", CInt(frm.Width), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Height", CInt(frm.Height), inifile)
+        ' When the form is minimized or maximized, Left/Top/Width/Height do not describe the normal
+        ' window, so RestoreBounds is saved instead.
+        If frm.WindowState = FormWindowState.Normal Then
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Left", frm.Left, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Top", frm.Top, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Width", frm.Width, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Height", frm.Height, inifile)
         Else
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Left", CInt(frm.RestoreBounds.Left), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Top", CInt(frm.RestoreBounds.Top), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Width", CInt(frm.RestoreBounds.Width), inifile)
-            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Height", CInt(frm.RestoreBounds.Height), inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Left", frm.RestoreBounds.Left, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Top", frm.RestoreBounds.Top, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Width", frm.RestoreBounds.Width, inifile)
+            helper.INI_WriteValueToFile("Geometry-" & frm.Name, "Height", frm.RestoreBounds.Height, inifile)
         End If
     End Sub
 
@@ -591,9 +590,8 @@ Partial Public Class form1
             ' Mouse capture must be released first, or Windows will not start the move loop from
             ' this message.
             ReleaseCapture()
-            ' 2 is the Win32 HTCAPTION hit-test code, so the window is dragged as if by its title
-            ' bar.
-            SendMessage(Handle, WM_NCLBUTTONDOWN, 2, 0)
+            ' The HT_CAPTION hit-test code makes the window drag as if by its title bar.
+            SendMessage(Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
         End If
     End Sub
 
@@ -646,10 +644,9 @@ Partial Public Class form1
             Case ResizeDirection.BottomRight
                 dirControl = HTBOTTOMRIGHT
             Case ResizeDirection.Bottom
-                ' 15 and 16 are the Win32 HTBOTTOM and HTBOTTOMLEFT hit-test codes.
-                dirControl = 15
+                dirControl = HTBOTTOM
             Case ResizeDirection.BottomLeft
-                dirControl = 16
+                dirControl = HTBOTTOMLEFT
         End Select
 
         ' ResizeDirection.None and unmatched values keep -1, so nothing is sent.
@@ -667,23 +664,23 @@ Partial Public Class form1
     End Sub
 
     Private Sub Form1_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
-        ' The resize border is a 6-pixel band. Corners are tested before edges so they take
+        ' The resize border is a BorderWidth-pixel band. Corners are tested before edges so they take
         ' priority where two edges meet.
-        If (e.Location.X < 6 And e.Location.Y < 6) Then
+        If (e.Location.X < BorderWidth And e.Location.Y < BorderWidth) Then
             resizeDir = ResizeDirection.TopLeft
-        ElseIf (e.Location.X < 6 And e.Location.Y > Me.Height - 6) Then
+        ElseIf (e.Location.X < BorderWidth And e.Location.Y > Me.Height - BorderWidth) Then
             resizeDir = ResizeDirection.BottomLeft
-        ElseIf (e.Location.X > Me.Width - 6 And e.Location.Y > Me.Height - 6) Then
+        ElseIf (e.Location.X > Me.Width - BorderWidth And e.Location.Y > Me.Height - BorderWidth) Then
             resizeDir = ResizeDirection.BottomRight
-        ElseIf (e.Location.X > Me.Width - 6 And e.Location.Y < 6) Then
+        ElseIf (e.Location.X > Me.Width - BorderWidth And e.Location.Y < BorderWidth) Then
             resizeDir = ResizeDirection.TopRight
-        ElseIf (e.Location.X < 6) Then
+        ElseIf (e.Location.X < BorderWidth) Then
             resizeDir = ResizeDirection.Left
-        ElseIf (e.Location.X > Me.Width - 6) Then
+        ElseIf (e.Location.X > Me.Width - BorderWidth) Then
             resizeDir = ResizeDirection.Right
-        ElseIf (e.Location.Y < 6) Then
+        ElseIf (e.Location.Y < BorderWidth) Then
             resizeDir = ResizeDirection.Top
-        ElseIf (e.Location.Y > Me.Height - 6) Then
+        ElseIf (e.Location.Y > Me.Height - BorderWidth) Then
             resizeDir = ResizeDirection.Bottom
         Else
             resizeDir = ResizeDirection.None
@@ -694,7 +691,7 @@ Partial Public Class form1
     Private Sub lblTitel_MouseDown(sender As Object, e As MouseEventArgs)
         If e.Button = MouseButtons.Left Then
             ReleaseCapture()
-            SendMessage(Handle, WM_NCLBUTTONDOWN, 2, 0)
+            SendMessage(Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
         End If
     End Sub
 
