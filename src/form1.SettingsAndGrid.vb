@@ -309,9 +309,9 @@ Partial Public Class form1
         Dim columnOrder As String = helper.INI_ReadValueFromFile("General", "ColumnOrder", "", inifile)
 
         If Not String.IsNullOrEmpty(columnOrder) Then
-            Dim parts As String() = columnOrder.Split(CChar(";"))
+            Dim parts As String() = columnOrder.Split(";"c)
             For Each part As String In parts
-                Dim columnData As String() = part.Split(CChar(":"))
+                Dim columnData As String() = part.Split(":"c)
                 ' Entries without exactly one ':', with a non-integer index, or naming an unknown
                 ' column are skipped.
                 If columnData.Length = 2 Then
@@ -522,7 +522,7 @@ Partial Public Class form1
 
 
         'read hide columns settings
-        Dim hideColumns As List(Of String) = helper.INI_ReadValueFromFile("General", "HideColumns", "", inifile).Split(CChar(",")).ToList()
+        Dim hideColumns As List(Of String) = helper.INI_ReadValueFromFile("General", "HideColumns", "", inifile).Split(","c).ToList()
 
         ' Loop through each column in the DataGridView
         For Each column As DataGridViewColumn In DataGridView1.Columns

@@ -164,7 +164,6 @@ Partial Public Class form1
                         Dim ocall(0), ofreq(0), oband(0), omode(0), ogesendet(0), oRawSignal(0) As String
                         Dim calllen As Short = 0
                         Dim freqlen As Short = 0
-                        Dim gMapLink As String = ""
                         ' add is reset per object, and the duplicate scan only ever sets it False,
                         ' so one matching row is enough.
                         Dim add As Boolean = True
@@ -213,7 +212,7 @@ Partial Public Class form1
                                 Dim Summit As String = If(spotObject("summitRef")?.ToString(), "")
                                 Dim SummitName As String = If(spotObject("summitName")?.ToString(), "")
                                 Dim SummitMeters As String = If(spotObject("summitHeight")?.ToString(), "")
-                                If SummitMeters <> "" Then SummitMeters = SummitMeters.ToString() & "m"
+                                If SummitMeters <> "" Then SummitMeters = SummitMeters & "m"
                                 Dim SummitPoints As String = If(spotObject("summitPoints")?.ToString(), "")
                                 Dim WWFFRef As String = If(spotObject("wwffRef")?.ToString(), "")
                                 Dim WWFFName As String = If(spotObject("wwffName")?.ToString(), "")
@@ -324,7 +323,6 @@ SkipQRZTest:
 
                                 'If grid not empty then check for dups (frequency is compared unless DisableFreqCheck is set)
                                 For Each row As DataGridViewRow In DataGridView1.Rows
-                                    Dim rowArray(row.Cells.Count - 1) As Object
                                     'row.Cells(0).Value=Callsign, row.Cells(1)=Spotter, row.Cells(2)=Time
                                     If DisableFreqCheck = True Then
                                         writeDebug($"tcpListenerPassiv: checking row: {row.Cells("Callsign").Value}, {row.Cells("Spotter").Value}, {row.Cells("Time").Value}")
@@ -461,7 +459,6 @@ SkipQRZTest:
                                 If UseWinNot = True Then
                                     writeDebug("use windows notification enabled - open notification window")
                                     'Open spot-notification-window to show the new spots
-                                    Dim callmax, freqmax As Short
                                     ' Pads calls and frequencies to the longest in this batch,
                                     ' e.g. "K1ABC" next to "DL1XYZ/P" (8 characters) gets 3
                                     ' trailing spaces.
@@ -471,11 +468,9 @@ SkipQRZTest:
                                     For k As Integer = 0 To UBound(ofreq, 1)
                                         If ofreq(k).Length > freqlen Then freqlen = ofreq(k).Length
                                     Next
-                                    callmax = calllen
-                                    freqmax = freqlen
                                     For k As Integer = 0 To UBound(ocall, 1)
-                                        Dim lcall As String = ocall(k).PadRight(callmax)
-                                        Dim lfreq As String = ofreq(k).PadRight(freqmax)
+                                        Dim lcall As String = ocall(k).PadRight(calllen)
+                                        Dim lfreq As String = ofreq(k).PadRight(freqlen)
                                         Dim lband As String = oband(k)
                                         Dim lmode As String = UCase(omode(k))
                                         Dim lgesendet As String = ogesendet(k)
@@ -503,7 +498,6 @@ SkipQRZTest:
 
                         If alertingDisabled = False Then
                             For Each row As DataGridViewRow In DataGridView1.Rows
-                                Dim rowArray(row.Cells.Count - 1) As Object
                                 'highlight new callsigns
                                 If row.Cells("neu").Value = "1" Then
                                     For Each cell As Object In row.Cells
@@ -517,7 +511,6 @@ SkipQRZTest:
                             ' With alerting disabled every row is reset to white on black, which
                             ' also removes earlier highlights.
                             For Each row As DataGridViewRow In DataGridView1.Rows
-                                Dim rowArray(row.Cells.Count - 1) As Object
                                 'reset the datagrid to black
                                 For Each cell As Object In row.Cells
                                     cell.Style.BackColor = Color.Black

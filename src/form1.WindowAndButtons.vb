@@ -282,9 +282,7 @@ Partial Public Class form1
             ' counter is a Double, so the function returns a Double. Any exception while reading
             ' rows gives 0.
             Dim counter = 0.0
-            Dim rowsColl As DataGridView = DataGridView1
-            For Each row As DataGridViewRow In rowsColl.Rows
-                Dim rowArray(row.Cells.Count - 1) As Object
+            For Each row As DataGridViewRow In DataGridView1.Rows
                 If row.Cells(5).Value = "1" Then
                     counter += 1
                 End If
@@ -305,10 +303,7 @@ Partial Public Class form1
             notification.Close()
             spotsConfirmed = True
             'set command to set background to black again
-            Dim rowsColl As DataGridView = DataGridView1
-
-            For Each row As DataGridViewRow In rowsColl.Rows
-                Dim rowArray(row.Cells.Count - 1) As Object
+            For Each row As DataGridViewRow In DataGridView1.Rows
                 ' Column 5 holds "1" for unconfirmed spots, and getUnconfirmedCount counts on the
                 ' same marker.
                 If row.Cells(5).Value = "1" Then 'New Spot
@@ -468,7 +463,6 @@ Partial Public Class form1
     End Sub
 
     Private Sub DataGridView1_CellMouseEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellMouseEnter
-        Dim columnName As String = DataGridView1.Columns(e.ColumnIndex).Name()
         If (e.ColumnIndex = 0 Or e.ColumnIndex = 3) Then
             DataGridView1.Cursor = Cursors.Hand
         Else

@@ -173,12 +173,7 @@ Public Class settings
     Private Sub loadSettings()
         Dim host As String
         Dim port As String
-        Dim u As String
-        Dim p As String
-        Dim uup As String
         Dim du As String
-        Dim db As String
-        Dim fTopmost As String
         Dim bFront As String
         Dim bMinimized As String
         Dim bUseWindowNotification As String
@@ -474,11 +469,10 @@ Public Class settings
 
             Dim host As String
             Dim port As String
-            Dim naU As String
             Dim newPw As String
             newPw = ebPW.Text
             Dim pwe As String
-            pwe = Hamalert_Cluster.Encryptor.Encrypt(newPw, "ENCRYPTION_KEY_PLACEHOLDER")
+            pwe = Encryptor.Encrypt(newPw, "ENCRYPTION_KEY_PLACEHOLDER")
 
 
             Dim qpw As String
@@ -636,7 +630,7 @@ Public Class settings
                 bHideConsole = ""
             End If
 
-            bFontsize = CStr(ebFontsize.Value)
+            bFontsize = ebFontsize.Value
             If cbTimesortDesc.Checked = True Then
                 bTimesort = "DESC"
             Else
