@@ -1,5 +1,4 @@
 Imports System.Drawing.Drawing2D
-Imports Hamalert_Cluster.SearchUI
 Imports System.Net.Sockets
 Imports System.IO
 Imports System.Threading

@@ -323,7 +323,6 @@ SkipQRZTest:
 
                                 'If grid not empty then check for dups (frequency is compared unless DisableFreqCheck is set)
                                 For Each row As DataGridViewRow In DataGridView1.Rows
-                                    'row.Cells(0).Value=Callsign, row.Cells(1)=Spotter, row.Cells(2)=Time
                                     If DisableFreqCheck = True Then
                                         writeDebug($"tcpListenerPassiv: checking row: {row.Cells("Callsign").Value}, {row.Cells("Spotter").Value}, {row.Cells("Time").Value}")
                                         writeDebug($"tcpListenerPassiv: to check: {fullCallsign.ToString()},{spotter.ToString()},{dxtime.ToString()}")

@@ -25,7 +25,7 @@ Partial Public Class form1
             Return True ' password not set, user did not choose to store password
         Else
             pw = Encryptor.Decrypt(encryptedPw, "ENCRYPTION_KEY_PLACEHOLDER")
-            ' Decryptor.Decrypt signals failure through the returned text, not by throwing, so the
+            ' Encryptor.Decrypt signals failure through the returned text, not by throwing, so the
             ' text is checked for the "EXCEPTION: " marker.
             If InStr(pw, "EXCEPTION: ") > 0 Then
                 helper.writeDebug(pw)
