@@ -148,7 +148,7 @@ Partial Public Class form1
             ' The timer is stopped before the await, so that further ticks cannot start
             ' overlapping attempts while this one runs.
             TimerReconnect.Stop()
-            Dim recOK = Await ConnectAndStartSessionAsync("timer reconnect", 5000, 15, CancellationToken.None)
+            Dim recOK = Await ConnectAndStartSessionAsync("timer reconnect", 5000, HeartbeatInitialDelaySeconds, CancellationToken.None)
             ' Another attempt is scheduled only if this one failed and no connection came up
             ' meanwhile.
             If recOK = False AndAlso connected = False Then
@@ -159,7 +159,7 @@ Partial Public Class form1
 
     Private Async Sub Button5_Click_1(sender As Object, e As EventArgs)
         rtOutput.Text = ""
-        Dim connectok = Await ConnectAndStartSessionAsync("manual retry button", 5000, 15, CancellationToken.None)
+        Dim connectok = Await ConnectAndStartSessionAsync("manual retry button", 5000, HeartbeatInitialDelaySeconds, CancellationToken.None)
         ' The connection state is checked before the return value, so the login error is shown
         ' only when still unconnected and the attempt returned False.
         If connected Then

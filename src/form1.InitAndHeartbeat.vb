@@ -115,7 +115,7 @@ Partial Public Class form1
             ' flag is set again.
             TelnetRestartNeeded = False
             writeDebug("InitApp() Start connect to telnet", 0, False)
-            Dim connectSuccess = Await ConnectAndStartSessionAsync("InitApp", 5000, 15, Nothing)
+            Dim connectSuccess = Await ConnectAndStartSessionAsync("InitApp", 5000, HeartbeatInitialDelaySeconds, Nothing)
             If connected Then
                 writeDebug("InitApp()  connected=" & connected, 0, False)
                 writeDebug("InitApp()  Sending set/json to cluster-server", 0, False)
@@ -156,7 +156,7 @@ Partial Public Class form1
             Catch ex As Exception
             End Try
 
-            Dim connectSuccess = Await Me.ConnectAndStartSessionAsync("manual connect", 5000, 15, Nothing)
+            Dim connectSuccess = Await Me.ConnectAndStartSessionAsync("manual connect", 5000, HeartbeatInitialDelaySeconds, Nothing)
             If connected Then
                 tray.Icon = My.Resources.hamalertgreen
             Else
@@ -180,12 +180,12 @@ Partial Public Class form1
 
     Private Async Function InitializeTelnetAsync(ct As CancellationToken) As Task
         writeDebug("InitializeTelnetAsync", 0, False)
-        Await Me.ConnectAndStartSessionAsync("legacy initialize", 5000, 15, ct)
+        Await Me.ConnectAndStartSessionAsync("legacy initialize", 5000, HeartbeatInitialDelaySeconds, ct)
     End Function
 
     Private Async Function TelnetConnectAsync(ct As CancellationToken) As Task
         writeDebug("TelnetConnectAsync-Task", 0, False)
-        Await Me.ConnectAndStartSessionAsync("legacy telnet connect", 5000, 15, ct)
+        Await Me.ConnectAndStartSessionAsync("legacy telnet connect", 5000, HeartbeatInitialDelaySeconds, ct)
     End Function
 
     Private Async Function WaitForStringAsync(ct As CancellationToken, targetString As String) As Task
